@@ -1192,7 +1192,7 @@ Partial Public NotInheritable Class RegistryScanner
         Dim pString2 As String
         Try
             For Each pString2 In Microsoft.Win32.Registry.ClassesRoot.OpenSubKey(pKeyName, True).GetSubKeyNames
-                CheckEntryKey(pKeyName & StringDecoder.Decode(1624241025) & pString2)
+                CheckClassEntry(pKeyName & StringDecoder.Decode(1624241025) & pString2)
                 CheckEntryKeysRecursive(pKeyName & StringDecoder.Decode(1624241025) & pString2)
                 Application.DoEvents()
             Next
