@@ -847,7 +847,11 @@ Partial Public NotInheritable Class RegistryScanner
     Private Sub ScanEmptyKeysRecursive(ByVal pRegistryKey As Microsoft.Win32.RegistryKey, ByVal pKeyName As String)
         Dim pString2 As String
         Try
-            For Each pString2 In pRegistryKey.OpenSubKey(pKeyName, True).GetSubKeyNames
+            Dim subKey As Microsoft.Win32.RegistryKey = pRegistryKey.OpenSubKey(pKeyName, True)
+            Dim subKeyNames As String() = subKey.GetSubKeyNames
+            subKey.Close()
+
+            For Each pString2 In subKeyNames
                 Try
                     ReportIfEmpty(pRegistryKey, pKeyName & StringDecoder.Decode(1624241025) & pString2)
                     ScanEmptyKeysRecursive(pRegistryKey, pKeyName & StringDecoder.Decode(1624241025) & pString2)
@@ -871,7 +875,11 @@ Partial Public NotInheritable Class RegistryScanner
     Private Sub AccumulateEmptyRecursive(ByVal pRegistryKey As Microsoft.Win32.RegistryKey, ByVal pKeyName As String)
         Dim pString2 As String
         Try
-            For Each pString2 In pRegistryKey.OpenSubKey(pKeyName, True).GetSubKeyNames
+            Dim subKey As Microsoft.Win32.RegistryKey = pRegistryKey.OpenSubKey(pKeyName, True)
+            Dim subKeyNames As String() = subKey.GetSubKeyNames
+            subKey.Close()
+
+            For Each pString2 In subKeyNames
                 Try
                     AccumulateEmpty(pRegistryKey, pKeyName & StringDecoder.Decode(1624241025) & pString2)
                     AccumulateEmptyRecursive(pRegistryKey, pKeyName & StringDecoder.Decode(1624241025) & pString2)
@@ -1065,7 +1073,11 @@ Partial Public NotInheritable Class RegistryScanner
     Private Sub CheckClassKeysRecursive(ByVal pName As String, ByVal pKeyName As String)
         Dim pString2 As String
         Try
-            For Each pString2 In Microsoft.Win32.Registry.ClassesRoot.OpenSubKey(pKeyName, True).GetSubKeyNames
+            Dim subKey As Microsoft.Win32.RegistryKey = Microsoft.Win32.Registry.ClassesRoot.OpenSubKey(pKeyName, True)
+            Dim subKeyNames As String() = subKey.GetSubKeyNames
+            subKey.Close()
+
+            For Each pString2 In subKeyNames
                 CheckClassKey(pName, pKeyName & StringDecoder.Decode(1624241025) & pString2)
                 CheckClassKeysRecursive(pName, pKeyName & StringDecoder.Decode(1624241025) & pString2)
                 Application.DoEvents()
@@ -1151,7 +1163,11 @@ Partial Public NotInheritable Class RegistryScanner
     Private Sub CheckClassValuesRecursive(ByVal pKeyName As String)
         Dim pString2 As String
         Try
-            For Each pString2 In Microsoft.Win32.Registry.ClassesRoot.OpenSubKey(pKeyName, True).GetSubKeyNames
+            Dim subKey As Microsoft.Win32.RegistryKey = Microsoft.Win32.Registry.ClassesRoot.OpenSubKey(pKeyName, True)
+            Dim subKeyNames As String() = subKey.GetSubKeyNames
+            subKey.Close()
+
+            For Each pString2 In subKeyNames
                 CheckClassValues(pKeyName & StringDecoder.Decode(1624241025) & pString2)
                 CheckClassValuesRecursive(pKeyName & StringDecoder.Decode(1624241025) & pString2)
                 Application.DoEvents()
@@ -1171,7 +1187,11 @@ Partial Public NotInheritable Class RegistryScanner
     Private Sub CheckUserKeysRecursive(ByVal pKeyName As String)
         Dim pString2 As String
         Try
-            For Each pString2 In Microsoft.Win32.Registry.CurrentUser.OpenSubKey(pKeyName, True).GetSubKeyNames
+            Dim subKey As Microsoft.Win32.RegistryKey = Microsoft.Win32.Registry.CurrentUser.OpenSubKey(pKeyName, True)
+            Dim subKeyNames As String() = subKey.GetSubKeyNames
+            subKey.Close()
+
+            For Each pString2 In subKeyNames
                 ' Checked before each child, so once it is False the remaining siblings are
                 ' skipped. Every level up the recursion stops too, since each checks the same
                 ' field.
@@ -1191,7 +1211,11 @@ Partial Public NotInheritable Class RegistryScanner
     Private Sub CheckEntryKeysRecursive(ByVal pKeyName As String)
         Dim pString2 As String
         Try
-            For Each pString2 In Microsoft.Win32.Registry.ClassesRoot.OpenSubKey(pKeyName, True).GetSubKeyNames
+            Dim subKey As Microsoft.Win32.RegistryKey = Microsoft.Win32.Registry.ClassesRoot.OpenSubKey(pKeyName, True)
+            Dim subKeyNames As String() = subKey.GetSubKeyNames
+            subKey.Close()
+
+            For Each pString2 In subKeyNames
                 CheckClassEntry(pKeyName & StringDecoder.Decode(1624241025) & pString2)
                 CheckEntryKeysRecursive(pKeyName & StringDecoder.Decode(1624241025) & pString2)
                 Application.DoEvents()
@@ -1255,7 +1279,11 @@ Partial Public NotInheritable Class RegistryScanner
     Private Sub CheckClassEntriesRecursive(ByVal pKeyName As String)
         Dim pString2 As String
         Try
-            For Each pString2 In Microsoft.Win32.Registry.ClassesRoot.OpenSubKey(pKeyName, True).GetSubKeyNames
+            Dim subKey As Microsoft.Win32.RegistryKey = Microsoft.Win32.Registry.ClassesRoot.OpenSubKey(pKeyName, True)
+            Dim subKeyNames As String() = subKey.GetSubKeyNames
+            subKey.Close()
+
+            For Each pString2 In subKeyNames
                 CheckClassEntry(pKeyName & StringDecoder.Decode(1624241025) & pString2)
                 CheckClassEntriesRecursive(pKeyName & StringDecoder.Decode(1624241025) & pString2)
                 Application.DoEvents()
@@ -1275,7 +1303,11 @@ Partial Public NotInheritable Class RegistryScanner
     Private Sub CheckClassKeysEmptyRecursive(ByVal pKeyName As String)
         Dim pString2 As String
         Try
-            For Each pString2 In Microsoft.Win32.Registry.ClassesRoot.OpenSubKey(pKeyName, True).GetSubKeyNames
+            Dim subKey As Microsoft.Win32.RegistryKey = Microsoft.Win32.Registry.ClassesRoot.OpenSubKey(pKeyName, True)
+            Dim subKeyNames As String() = subKey.GetSubKeyNames
+            subKey.Close()
+
+            For Each pString2 In subKeyNames
                 If Not Me.keepScanning Then
                     Exit Sub
                 End If
@@ -1296,7 +1328,11 @@ Partial Public NotInheritable Class RegistryScanner
     Private Sub CheckKeyTree(ByVal pRegistryKey As Microsoft.Win32.RegistryKey, ByVal pKeyName As String)
         Dim pString2 As String
         Try
-            For Each pString2 In pRegistryKey.OpenSubKey(pKeyName, True).GetSubKeyNames
+            Dim subKey As Microsoft.Win32.RegistryKey = pRegistryKey.OpenSubKey(pKeyName, True)
+            Dim subKeyNames As String() = subKey.GetSubKeyNames
+            subKey.Close()
+
+            For Each pString2 In subKeyNames
 
                 Try
                     ' The ignore test gets the full path below pRegistryKey, so ignore entries and
@@ -1381,7 +1417,11 @@ Partial Public NotInheritable Class RegistryScanner
     Private Sub CheckPathKeysRecursive(ByVal pKeyName As String)
         Dim pString2 As String
         Try
-            For Each pString2 In Microsoft.Win32.Registry.ClassesRoot.OpenSubKey(pKeyName, True).GetSubKeyNames
+            Dim subKey As Microsoft.Win32.RegistryKey = Microsoft.Win32.Registry.ClassesRoot.OpenSubKey(pKeyName, True)
+            Dim subKeyNames As String() = subKey.GetSubKeyNames
+            subKey.Close()
+
+            For Each pString2 In subKeyNames
                 CheckPathKey(pKeyName & StringDecoder.Decode(1624241025) & pString2)
                 CheckPathKeysRecursive(pKeyName & StringDecoder.Decode(1624241025) & pString2)
                 Application.DoEvents()
@@ -1553,6 +1593,10 @@ Partial Public NotInheritable Class RegistryScanner
         Catch ex As Exception
             OnExceptionGenerated(ex)
             Return False
+        Finally
+            If subKey IsNot Nothing Then
+                subKey.Close()
+            End If
         End Try
 
         Return False
