@@ -30,8 +30,8 @@ Public Class MainForm
         ' Docked controls are laid out from the last added, so the filling list comes first.
         Me.Controls.AddRange(New Control() {Me.findingsList, Me.errorList, Me.statusLabel, Me.scanButton, Me.exclusionsBox})
 
-        Me.scanner.AddErrorHandler(New EventHandler(Of LogEventArgs)(AddressOf Me.OnFinding))
-        Me.scanner.AddErrorHandler(New EventHandler(Of ProgressEventArgs)(AddressOf Me.OnProgress))
+        Me.scanner.AddLogHandler(New EventHandler(Of LogEventArgs)(AddressOf Me.OnFinding))
+        Me.scanner.AddProgressHandler(New EventHandler(Of ProgressEventArgs)(AddressOf Me.OnProgress))
         Me.scanner.AddErrorHandler(New EventHandler(Of System.IO.ErrorEventArgs)(AddressOf Me.OnError))
     End Sub
 

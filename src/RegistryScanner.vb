@@ -42,28 +42,27 @@ Partial Public NotInheritable Class RegistryScanner
 #Region " Handlers "
 
     ''' <summary>
-    ''' Add and remove lock the instance, so concurrent changes don't lose a handler. The overload
-    ''' is chosen by the handler's argument type: this pair sets the log handler that receives
-    ''' findings, the others the progress and error handlers. Combine with a Nothing field returns
-    ''' pHandler itself, and removing the last handler sets the field back to Nothing.
+    ''' Add and remove lock the instance, so concurrent changes don't lose a handler. The log
+    ''' handler receives findings, the others the progress and errors. Combine with a Nothing field
+    ''' returns pHandler itself, and removing the last handler sets the field back to Nothing.
     ''' </summary>
     <System.Runtime.CompilerServices.MethodImpl(System.Runtime.CompilerServices.MethodImplOptions.Synchronized)>
-    Public Sub AddErrorHandler(ByVal pHandler As EventHandler(Of LogEventArgs))
+    Public Sub AddLogHandler(ByVal pHandler As EventHandler(Of LogEventArgs))
         Me.logHandler = CType(System.Delegate.Combine(Me.logHandler, pHandler), EventHandler(Of LogEventArgs))
     End Sub
 
     <System.Runtime.CompilerServices.MethodImpl(System.Runtime.CompilerServices.MethodImplOptions.Synchronized)>
-    Public Sub RemoveErrorHandler(ByVal pHandler As EventHandler(Of LogEventArgs))
+    Public Sub RemoveLogHandler(ByVal pHandler As EventHandler(Of LogEventArgs))
         Me.logHandler = CType(System.Delegate.Remove(Me.logHandler, pHandler), EventHandler(Of LogEventArgs))
     End Sub
 
     <System.Runtime.CompilerServices.MethodImpl(System.Runtime.CompilerServices.MethodImplOptions.Synchronized)>
-    Public Sub AddErrorHandler(ByVal pHandler As EventHandler(Of ProgressEventArgs))
+    Public Sub AddProgressHandler(ByVal pHandler As EventHandler(Of ProgressEventArgs))
         Me.progressHandler = CType(System.Delegate.Combine(Me.progressHandler, pHandler), EventHandler(Of ProgressEventArgs))
     End Sub
 
     <System.Runtime.CompilerServices.MethodImpl(System.Runtime.CompilerServices.MethodImplOptions.Synchronized)>
-    Public Sub RemoveErrorHandler(ByVal pHandler As EventHandler(Of ProgressEventArgs))
+    Public Sub RemoveProgressHandler(ByVal pHandler As EventHandler(Of ProgressEventArgs))
         Me.progressHandler = CType(System.Delegate.Remove(Me.progressHandler, pHandler), EventHandler(Of ProgressEventArgs))
     End Sub
 

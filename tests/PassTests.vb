@@ -14,8 +14,8 @@ Public Class PassTests
         Dim logHandler As New EventHandler(Of LogEventArgs)(Sub(sender, e) logs.Add(e))
         Dim progressHandler As New EventHandler(Of ProgressEventArgs)(Sub(sender, e) progress.Add(e))
         Dim errorHandler As New EventHandler(Of ErrorEventArgs)(Sub(sender, e) failures.Add(e))
-        scanner.AddErrorHandler(logHandler)
-        scanner.AddErrorHandler(progressHandler)
+        scanner.AddLogHandler(logHandler)
+        scanner.AddProgressHandler(progressHandler)
         scanner.AddErrorHandler(errorHandler)
         With Registry.LocalMachine.CreateSubKey(Decode(1624237019))
             .SetValue("zero", "0")
@@ -30,8 +30,8 @@ Public Class PassTests
         Assert.IsType(Of InvalidCastException)(failures.Single.GetException)
 
         Dim progressCount As Integer = progress.Count
-        scanner.RemoveErrorHandler(logHandler)
-        scanner.RemoveErrorHandler(progressHandler)
+        scanner.RemoveLogHandler(logHandler)
+        scanner.RemoveProgressHandler(progressHandler)
         scanner.RemoveErrorHandler(errorHandler)
         scanner.CleanZeroValues()
         Assert.Single(logs)

@@ -27,7 +27,7 @@ Public MustInherit Class ScannerTestBase
             Next
         Next
 
-        Me.scanner.AddErrorHandler(New EventHandler(Of LogEventArgs)(Sub(sender, e) Me.findings.Add(e)))
+        Me.scanner.AddLogHandler(New EventHandler(Of LogEventArgs)(Sub(sender, e) Me.findings.Add(e)))
         Me.scanner.AddErrorHandler(New EventHandler(Of ErrorEventArgs)(Sub(sender, e) Me.errors.Add(e.GetException)))
     End Sub
 
