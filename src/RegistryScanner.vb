@@ -272,8 +272,8 @@ Partial Public NotInheritable Class RegistryScanner
             OnStatusChanged(StringDecoder.Decode(1624237920), StringDecoder.Decode(1624237892))
             Application.DoEvents()
 
-            Dim pString As String
-            Dim pString2 As String
+            Dim folderPath As String
+            Dim filePath As String
 
             Try
                 Me.currentKey = Microsoft.Win32.Registry.LocalMachine.OpenSubKey(StringDecoder.Decode(1624237892), True)
@@ -283,21 +283,21 @@ Partial Public NotInheritable Class RegistryScanner
                     Application.DoEvents()
 
                     Try
-                        pString = CStr(Me.currentKey.GetValue(Me.currentName, String.Empty))
+                        folderPath = CStr(Me.currentKey.GetValue(Me.currentName, String.Empty))
 
-                        If pString = String.Empty Then
+                        If folderPath = String.Empty Then
                             OnMissingReference(StringDecoder.Decode(1624243595), StringDecoder.Decode(1624237892), Me.currentName, String.Empty, StringDecoder.Decode(1624237815), StringDecoder.Decode(1624238704))
                         Else
                             ' Avoids doubling the separator when the folder already ends with one.
-                            If pString.EndsWith(StringDecoder.Decode(1624241025)) Then
-                                pString2 = pString & Me.currentName
+                            If folderPath.EndsWith(StringDecoder.Decode(1624241025)) Then
+                                filePath = folderPath & Me.currentName
                             Else
-                                pString2 = pString & StringDecoder.Decode(1624241025) & Me.currentName
+                                filePath = folderPath & StringDecoder.Decode(1624241025) & Me.currentName
                             End If
 
-                            If IsReferenceMissing(pString2) Then
+                            If IsReferenceMissing(filePath) Then
                                 ' The finding carries the folder data, not the joined path.
-                                OnMissingReference(StringDecoder.Decode(1624243595), StringDecoder.Decode(1624237892), Me.currentName, pString, StringDecoder.Decode(1624237815), StringDecoder.Decode(1624238704))
+                                OnMissingReference(StringDecoder.Decode(1624243595), StringDecoder.Decode(1624237892), Me.currentName, folderPath, StringDecoder.Decode(1624237815), StringDecoder.Decode(1624238704))
                             End If
                         End If
                     Catch ex As Exception
@@ -317,19 +317,19 @@ Partial Public NotInheritable Class RegistryScanner
                     Application.DoEvents()
 
                     Try
-                        pString = CStr(Me.currentKey.GetValue(Me.currentName, String.Empty))
+                        folderPath = CStr(Me.currentKey.GetValue(Me.currentName, String.Empty))
 
-                        If pString = String.Empty Then
+                        If folderPath = String.Empty Then
                             OnMissingReference(StringDecoder.Decode(1624243595), StringDecoder.Decode(1624237796), Me.currentName, String.Empty, StringDecoder.Decode(1624237815), StringDecoder.Decode(1624238704))
                         Else
-                            If pString.EndsWith(StringDecoder.Decode(1624241025)) Then
-                                pString2 = pString & Me.currentName
+                            If folderPath.EndsWith(StringDecoder.Decode(1624241025)) Then
+                                filePath = folderPath & Me.currentName
                             Else
-                                pString2 = pString & StringDecoder.Decode(1624241025) & Me.currentName
+                                filePath = folderPath & StringDecoder.Decode(1624241025) & Me.currentName
                             End If
 
-                            If IsReferenceMissing(pString2) Then
-                                OnMissingReference(StringDecoder.Decode(1624243595), StringDecoder.Decode(1624237796), Me.currentName, pString, StringDecoder.Decode(1624237815), StringDecoder.Decode(1624238704))
+                            If IsReferenceMissing(filePath) Then
+                                OnMissingReference(StringDecoder.Decode(1624243595), StringDecoder.Decode(1624237796), Me.currentName, folderPath, StringDecoder.Decode(1624237815), StringDecoder.Decode(1624238704))
                             End If
                         End If
                     Catch ex As Exception
@@ -575,8 +575,8 @@ Partial Public NotInheritable Class RegistryScanner
             Application.DoEvents()
 
             Dim subKey As Microsoft.Win32.RegistryKey
-            Dim pBoolean As Boolean
-            Dim pBoolean2 As Boolean
+            Dim firstKeyHasValues As Boolean
+            Dim secondKeyHasValues As Boolean
             Dim entryName As String
             Dim entryValue As String
 
@@ -587,8 +587,8 @@ Partial Public NotInheritable Class RegistryScanner
 
                     ' Reset for each subkey. The flags record whether each nested key exists and
                     ' has values.
-                    pBoolean = False
-                    pBoolean2 = False
+                    firstKeyHasValues = False
+                    secondKeyHasValues = False
 
                     OnStatusChanged(StringDecoder.Decode(1624236828), StringDecoder.Decode(1624237161) & Me.currentName)
                     Application.DoEvents()
@@ -599,11 +599,11 @@ Partial Public NotInheritable Class RegistryScanner
                         ' An exception from the open leaves the flag False, so an unreadable
                         ' nested key counts as absent.
                         If subKey Is Nothing Then
-                            pBoolean = False
+                            firstKeyHasValues = False
                         ElseIf HasNoValues(Microsoft.Win32.Registry.CurrentUser, StringDecoder.Decode(1624237161) & Me.currentName & StringDecoder.Decode(1624236791)) Then
-                            pBoolean = False
+                            firstKeyHasValues = False
                         Else
-                            pBoolean = True
+                            firstKeyHasValues = True
 
                             For Each entryName In subKey.GetValueNames
 
@@ -636,11 +636,11 @@ Partial Public NotInheritable Class RegistryScanner
                         subKey = Microsoft.Win32.Registry.CurrentUser.OpenSubKey(StringDecoder.Decode(1624237161) & Me.currentName & StringDecoder.Decode(1624236709), True)
 
                         If subKey Is Nothing Then
-                            pBoolean2 = False
+                            secondKeyHasValues = False
                         ElseIf HasNoValues(Microsoft.Win32.Registry.CurrentUser, StringDecoder.Decode(1624237161) & Me.currentName & StringDecoder.Decode(1624236709)) Then
-                            pBoolean2 = False
+                            secondKeyHasValues = False
                         Else
-                            pBoolean2 = True
+                            secondKeyHasValues = True
 
                             For Each entryName In subKey.GetValueNames
 
@@ -657,7 +657,7 @@ Partial Public NotInheritable Class RegistryScanner
                         OnExceptionGenerated(ex)
                     End Try
 
-                    If pBoolean = False AndAlso pBoolean2 = False Then
+                    If firstKeyHasValues = False AndAlso secondKeyHasValues = False Then
                         OnMissingReference(StringDecoder.Decode(1624243619), StringDecoder.Decode(1624237161) & Me.currentName, String.Empty, String.Empty, StringDecoder.Decode(1624236757), StringDecoder.Decode(1624240165))
                     End If
                 Next
@@ -844,16 +844,16 @@ Partial Public NotInheritable Class RegistryScanner
     End Sub
 
     Private Sub ScanEmptyKeysRecursive(ByVal pRegistryKey As Microsoft.Win32.RegistryKey, ByVal pKeyName As String)
-        Dim pString2 As String
+        Dim subKeyName As String
         Try
             Dim subKey As Microsoft.Win32.RegistryKey = pRegistryKey.OpenSubKey(pKeyName, True)
             Dim subKeyNames As String() = subKey.GetSubKeyNames
             subKey.Close()
 
-            For Each pString2 In subKeyNames
+            For Each subKeyName In subKeyNames
                 Try
-                    ReportIfEmpty(pRegistryKey, pKeyName & StringDecoder.Decode(1624241025) & pString2)
-                    ScanEmptyKeysRecursive(pRegistryKey, pKeyName & StringDecoder.Decode(1624241025) & pString2)
+                    ReportIfEmpty(pRegistryKey, pKeyName & StringDecoder.Decode(1624241025) & subKeyName)
+                    ScanEmptyKeysRecursive(pRegistryKey, pKeyName & StringDecoder.Decode(1624241025) & subKeyName)
                 Catch ex As Exception
                     OnExceptionGenerated(ex)
                 End Try
@@ -872,16 +872,16 @@ Partial Public NotInheritable Class RegistryScanner
     End Sub
 
     Private Sub AccumulateEmptyRecursive(ByVal pRegistryKey As Microsoft.Win32.RegistryKey, ByVal pKeyName As String)
-        Dim pString2 As String
+        Dim subKeyName As String
         Try
             Dim subKey As Microsoft.Win32.RegistryKey = pRegistryKey.OpenSubKey(pKeyName, True)
             Dim subKeyNames As String() = subKey.GetSubKeyNames
             subKey.Close()
 
-            For Each pString2 In subKeyNames
+            For Each subKeyName In subKeyNames
                 Try
-                    AccumulateEmpty(pRegistryKey, pKeyName & StringDecoder.Decode(1624241025) & pString2)
-                    AccumulateEmptyRecursive(pRegistryKey, pKeyName & StringDecoder.Decode(1624241025) & pString2)
+                    AccumulateEmpty(pRegistryKey, pKeyName & StringDecoder.Decode(1624241025) & subKeyName)
+                    AccumulateEmptyRecursive(pRegistryKey, pKeyName & StringDecoder.Decode(1624241025) & subKeyName)
                 Catch ex As Exception
                     OnExceptionGenerated(ex)
                 End Try
@@ -1070,15 +1070,15 @@ Partial Public NotInheritable Class RegistryScanner
     End Sub
 
     Private Sub CheckClassKeysRecursive(ByVal pName As String, ByVal pKeyName As String)
-        Dim pString2 As String
+        Dim subKeyName As String
         Try
             Dim subKey As Microsoft.Win32.RegistryKey = Microsoft.Win32.Registry.ClassesRoot.OpenSubKey(pKeyName, True)
             Dim subKeyNames As String() = subKey.GetSubKeyNames
             subKey.Close()
 
-            For Each pString2 In subKeyNames
-                CheckClassKey(pName, pKeyName & StringDecoder.Decode(1624241025) & pString2)
-                CheckClassKeysRecursive(pName, pKeyName & StringDecoder.Decode(1624241025) & pString2)
+            For Each subKeyName In subKeyNames
+                CheckClassKey(pName, pKeyName & StringDecoder.Decode(1624241025) & subKeyName)
+                CheckClassKeysRecursive(pName, pKeyName & StringDecoder.Decode(1624241025) & subKeyName)
                 Application.DoEvents()
             Next
         Catch ex As Exception
@@ -1160,15 +1160,15 @@ Partial Public NotInheritable Class RegistryScanner
     End Sub
 
     Private Sub CheckClassValuesRecursive(ByVal pKeyName As String)
-        Dim pString2 As String
+        Dim subKeyName As String
         Try
             Dim subKey As Microsoft.Win32.RegistryKey = Microsoft.Win32.Registry.ClassesRoot.OpenSubKey(pKeyName, True)
             Dim subKeyNames As String() = subKey.GetSubKeyNames
             subKey.Close()
 
-            For Each pString2 In subKeyNames
-                CheckClassValues(pKeyName & StringDecoder.Decode(1624241025) & pString2)
-                CheckClassValuesRecursive(pKeyName & StringDecoder.Decode(1624241025) & pString2)
+            For Each subKeyName In subKeyNames
+                CheckClassValues(pKeyName & StringDecoder.Decode(1624241025) & subKeyName)
+                CheckClassValuesRecursive(pKeyName & StringDecoder.Decode(1624241025) & subKeyName)
                 Application.DoEvents()
             Next
         Catch ex As Exception
@@ -1184,13 +1184,13 @@ Partial Public NotInheritable Class RegistryScanner
     End Sub
 
     Private Sub CheckUserKeysRecursive(ByVal pKeyName As String)
-        Dim pString2 As String
+        Dim subKeyName As String
         Try
             Dim subKey As Microsoft.Win32.RegistryKey = Microsoft.Win32.Registry.CurrentUser.OpenSubKey(pKeyName, True)
             Dim subKeyNames As String() = subKey.GetSubKeyNames
             subKey.Close()
 
-            For Each pString2 In subKeyNames
+            For Each subKeyName In subKeyNames
                 ' Checked before each child, so once it is False the remaining siblings are
                 ' skipped. Every level up the recursion stops too, since each checks the same
                 ' field.
@@ -1198,8 +1198,8 @@ Partial Public NotInheritable Class RegistryScanner
                     Exit Sub
                 End If
 
-                CheckUserKeyEmpty(pKeyName & StringDecoder.Decode(1624241025) & pString2)
-                CheckUserKeysRecursive(pKeyName & StringDecoder.Decode(1624241025) & pString2)
+                CheckUserKeyEmpty(pKeyName & StringDecoder.Decode(1624241025) & subKeyName)
+                CheckUserKeysRecursive(pKeyName & StringDecoder.Decode(1624241025) & subKeyName)
                 Application.DoEvents()
             Next
         Catch ex As Exception
@@ -1208,15 +1208,15 @@ Partial Public NotInheritable Class RegistryScanner
     End Sub
 
     Private Sub CheckEntryKeysRecursive(ByVal pKeyName As String)
-        Dim pString2 As String
+        Dim subKeyName As String
         Try
             Dim subKey As Microsoft.Win32.RegistryKey = Microsoft.Win32.Registry.ClassesRoot.OpenSubKey(pKeyName, True)
             Dim subKeyNames As String() = subKey.GetSubKeyNames
             subKey.Close()
 
-            For Each pString2 In subKeyNames
-                CheckClassEntry(pKeyName & StringDecoder.Decode(1624241025) & pString2)
-                CheckEntryKeysRecursive(pKeyName & StringDecoder.Decode(1624241025) & pString2)
+            For Each subKeyName In subKeyNames
+                CheckClassEntry(pKeyName & StringDecoder.Decode(1624241025) & subKeyName)
+                CheckEntryKeysRecursive(pKeyName & StringDecoder.Decode(1624241025) & subKeyName)
                 Application.DoEvents()
             Next
         Catch ex As Exception
@@ -1276,15 +1276,15 @@ Partial Public NotInheritable Class RegistryScanner
     End Sub
 
     Private Sub CheckClassEntriesRecursive(ByVal pKeyName As String)
-        Dim pString2 As String
+        Dim subKeyName As String
         Try
             Dim subKey As Microsoft.Win32.RegistryKey = Microsoft.Win32.Registry.ClassesRoot.OpenSubKey(pKeyName, True)
             Dim subKeyNames As String() = subKey.GetSubKeyNames
             subKey.Close()
 
-            For Each pString2 In subKeyNames
-                CheckClassEntry(pKeyName & StringDecoder.Decode(1624241025) & pString2)
-                CheckClassEntriesRecursive(pKeyName & StringDecoder.Decode(1624241025) & pString2)
+            For Each subKeyName In subKeyNames
+                CheckClassEntry(pKeyName & StringDecoder.Decode(1624241025) & subKeyName)
+                CheckClassEntriesRecursive(pKeyName & StringDecoder.Decode(1624241025) & subKeyName)
                 Application.DoEvents()
             Next
         Catch ex As Exception
@@ -1300,19 +1300,19 @@ Partial Public NotInheritable Class RegistryScanner
     ''' Stops the same way as CheckUserKeysRecursive once keepScanning is False.
     ''' </summary>
     Private Sub CheckClassKeysEmptyRecursive(ByVal pKeyName As String)
-        Dim pString2 As String
+        Dim subKeyName As String
         Try
             Dim subKey As Microsoft.Win32.RegistryKey = Microsoft.Win32.Registry.ClassesRoot.OpenSubKey(pKeyName, True)
             Dim subKeyNames As String() = subKey.GetSubKeyNames
             subKey.Close()
 
-            For Each pString2 In subKeyNames
+            For Each subKeyName In subKeyNames
                 If Not Me.keepScanning Then
                     Exit Sub
                 End If
 
-                CheckClassKeyEmpty(pKeyName & StringDecoder.Decode(1624241025) & pString2)
-                CheckClassKeysEmptyRecursive(pKeyName & StringDecoder.Decode(1624241025) & pString2)
+                CheckClassKeyEmpty(pKeyName & StringDecoder.Decode(1624241025) & subKeyName)
+                CheckClassKeysEmptyRecursive(pKeyName & StringDecoder.Decode(1624241025) & subKeyName)
                 Application.DoEvents()
             Next
         Catch ex As Exception
@@ -1325,19 +1325,19 @@ Partial Public NotInheritable Class RegistryScanner
     ''' its subtree, so a key's findings are raised before those of the keys under it.
     ''' </summary>
     Private Sub CheckKeyTree(ByVal pRegistryKey As Microsoft.Win32.RegistryKey, ByVal pKeyName As String)
-        Dim pString2 As String
+        Dim subKeyName As String
         Try
             Dim subKey As Microsoft.Win32.RegistryKey = pRegistryKey.OpenSubKey(pKeyName, True)
             Dim subKeyNames As String() = subKey.GetSubKeyNames
             subKey.Close()
 
-            For Each pString2 In subKeyNames
+            For Each subKeyName In subKeyNames
 
                 Try
                     ' The ignore test gets the full path below pRegistryKey, so ignore entries and
                     ' exclusions must be full paths. A skipped key's whole subtree is skipped too.
-                    If Not IsIgnoredKey(pKeyName & StringDecoder.Decode(1624241025) & pString2) Then
-                        OnStatusChanged(StringDecoder.Decode(1624236875), pKeyName & StringDecoder.Decode(1624241025) & pString2)
+                    If Not IsIgnoredKey(pKeyName & StringDecoder.Decode(1624241025) & subKeyName) Then
+                        OnStatusChanged(StringDecoder.Decode(1624236875), pKeyName & StringDecoder.Decode(1624241025) & subKeyName)
                         Application.DoEvents()
 
                         ' An empty pKeyName means the walk is at pRegistryKey itself, so children
@@ -1345,16 +1345,16 @@ Partial Public NotInheritable Class RegistryScanner
                         If pKeyName <> String.Empty Then
                             ' Keys whose path ends with this suffix have ROT13-encoded value names
                             ' and go through CleanKeyValues instead.
-                            If CStr(pKeyName & StringDecoder.Decode(1624241025) & pString2).ToLower.EndsWith(StringDecoder.Decode(1624234820)) Then
-                                CleanKeyValues(pRegistryKey, pKeyName & StringDecoder.Decode(1624241025) & pString2)
+                            If CStr(pKeyName & StringDecoder.Decode(1624241025) & subKeyName).ToLower.EndsWith(StringDecoder.Decode(1624234820)) Then
+                                CleanKeyValues(pRegistryKey, pKeyName & StringDecoder.Decode(1624241025) & subKeyName)
                             Else
-                                CheckKeyValues(pRegistryKey, pKeyName & StringDecoder.Decode(1624241025) & pString2)
+                                CheckKeyValues(pRegistryKey, pKeyName & StringDecoder.Decode(1624241025) & subKeyName)
                             End If
 
-                            CheckKeyTree(pRegistryKey, pKeyName & StringDecoder.Decode(1624241025) & pString2)
+                            CheckKeyTree(pRegistryKey, pKeyName & StringDecoder.Decode(1624241025) & subKeyName)
                         Else
-                            CheckKeyValues(pRegistryKey, pString2)
-                            CheckKeyTree(pRegistryKey, pString2)
+                            CheckKeyValues(pRegistryKey, subKeyName)
+                            CheckKeyTree(pRegistryKey, subKeyName)
                         End If
                     End If
                 Catch ex As Exception 'Logging suspended.
@@ -1414,15 +1414,15 @@ Partial Public NotInheritable Class RegistryScanner
     End Sub
 
     Private Sub CheckPathKeysRecursive(ByVal pKeyName As String)
-        Dim pString2 As String
+        Dim subKeyName As String
         Try
             Dim subKey As Microsoft.Win32.RegistryKey = Microsoft.Win32.Registry.ClassesRoot.OpenSubKey(pKeyName, True)
             Dim subKeyNames As String() = subKey.GetSubKeyNames
             subKey.Close()
 
-            For Each pString2 In subKeyNames
-                CheckPathKey(pKeyName & StringDecoder.Decode(1624241025) & pString2)
-                CheckPathKeysRecursive(pKeyName & StringDecoder.Decode(1624241025) & pString2)
+            For Each subKeyName In subKeyNames
+                CheckPathKey(pKeyName & StringDecoder.Decode(1624241025) & subKeyName)
+                CheckPathKeysRecursive(pKeyName & StringDecoder.Decode(1624241025) & subKeyName)
                 Application.DoEvents()
             Next
         Catch ex As Exception
