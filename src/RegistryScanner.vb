@@ -781,9 +781,7 @@ Partial Public NotInheritable Class RegistryScanner
 
 
             Try
-                Dim subKeyNames As String() = Microsoft.Win32.Registry.LocalMachine.OpenSubKey(StringDecoder.Decode(1624235168), True).GetSubKeyNames
-
-                For Each subKeyName As String In subKeyNames
+                For Each subKeyName As String In Microsoft.Win32.Registry.LocalMachine.OpenSubKey(StringDecoder.Decode(1624235168), True).GetSubKeyNames
                     OnStatusChanged(StringDecoder.Decode(1624235342), StringDecoder.Decode(1624235096) & subKeyName)
                     Application.DoEvents()
 
@@ -1345,7 +1343,7 @@ Partial Public NotInheritable Class RegistryScanner
                         If pKeyName <> String.Empty Then
                             ' Keys whose path ends with this suffix have ROT13-encoded value names
                             ' and go through CleanKeyValues instead.
-                            If CStr(pKeyName & StringDecoder.Decode(1624241025) & subKeyName).ToLower.EndsWith(StringDecoder.Decode(1624234820)) Then
+                            If (pKeyName & StringDecoder.Decode(1624241025) & subKeyName).ToLower.EndsWith(StringDecoder.Decode(1624234820)) Then
                                 CleanKeyValues(pRegistryKey, pKeyName & StringDecoder.Decode(1624241025) & subKeyName)
                             Else
                                 CheckKeyValues(pRegistryKey, pKeyName & StringDecoder.Decode(1624241025) & subKeyName)
@@ -1533,9 +1531,9 @@ Partial Public NotInheritable Class RegistryScanner
 
             For Each character As Char In pName
                 If Not IsLiteralChar(character) Then
-                    result &= Rot13(CStr(character))
+                    result &= Rot13(character)
                 Else
-                    result &= CStr(character)
+                    result &= character
                 End If
             Next
 
@@ -1555,7 +1553,7 @@ Partial Public NotInheritable Class RegistryScanner
     Private Function IsIgnoredKey(ByVal pKeyName As String) As Boolean
         pKeyName = pKeyName.ToLower
 
-        If pKeyName.ToLower = StringDecoder.Decode(1624234652) OrElse pKeyName = StringDecoder.Decode(1624234629) OrElse pKeyName = StringDecoder.Decode(1624234563) OrElse pKeyName = StringDecoder.Decode(1624233451) OrElse pKeyName = StringDecoder.Decode(1624233390) OrElse pKeyName = StringDecoder.Decode(1624233333) OrElse pKeyName = StringDecoder.Decode(1624233295) OrElse pKeyName = StringDecoder.Decode(1624233252) OrElse pKeyName = StringDecoder.Decode(1624233193) OrElse pKeyName = StringDecoder.Decode(1624233122) OrElse pKeyName = StringDecoder.Decode(1624233060) OrElse pKeyName = StringDecoder.Decode(1624232982) OrElse pKeyName = StringDecoder.Decode(1624233954) OrElse pKeyName = StringDecoder.Decode(1624233904) OrElse Me.exclusions.IsExcluded(pKeyName) Then
+        If pKeyName = StringDecoder.Decode(1624234652) OrElse pKeyName = StringDecoder.Decode(1624234629) OrElse pKeyName = StringDecoder.Decode(1624234563) OrElse pKeyName = StringDecoder.Decode(1624233451) OrElse pKeyName = StringDecoder.Decode(1624233390) OrElse pKeyName = StringDecoder.Decode(1624233333) OrElse pKeyName = StringDecoder.Decode(1624233295) OrElse pKeyName = StringDecoder.Decode(1624233252) OrElse pKeyName = StringDecoder.Decode(1624233193) OrElse pKeyName = StringDecoder.Decode(1624233122) OrElse pKeyName = StringDecoder.Decode(1624233060) OrElse pKeyName = StringDecoder.Decode(1624232982) OrElse pKeyName = StringDecoder.Decode(1624233954) OrElse pKeyName = StringDecoder.Decode(1624233904) OrElse Me.exclusions.IsExcluded(pKeyName) Then
             Return True
         Else
             Return False
@@ -1614,7 +1612,7 @@ Partial Public NotInheritable Class RegistryScanner
             result = String.Empty
 
             For index = 0 To pText.Length - 1
-                code = Asc(Convert.ToChar(pText.Substring(index, 1)))
+                code = Asc(pText(index))
 
                 If code >= 97 And code <= 109 Then
                     code += 13
@@ -1626,7 +1624,7 @@ Partial Public NotInheritable Class RegistryScanner
                     code -= 13
                 End If
 
-                result &= CStr(ChrW(code))
+                result &= ChrW(code)
             Next
 
             Return result
@@ -1743,7 +1741,7 @@ Partial Public NotInheritable Class RegistryScanner
 
                 If filePath.StartsWith(StringDecoder.Decode(1624233610)) Then
                     ' Only the first character of the drive root is used, e.g. "C" from C:\.
-                    filePath = CStr(GetSystemDriveRoot()(0)) & filePath
+                    filePath = GetSystemDriveRoot()(0) & filePath
                 End If
 
                 If Not filePath.Contains(StringDecoder.Decode(1624239681)) Then
@@ -1938,7 +1936,7 @@ Partial Public NotInheritable Class RegistryScanner
     ''' C:\. This holds only while the system directory is two levels below the drive root.
     ''' </summary>
     Private Function GetSystemDriveRoot() As String
-        Return System.IO.Directory.GetParent(System.IO.Directory.GetParent(Environment.SystemDirectory.ToString).ToString).ToString
+        Return System.IO.Directory.GetParent(System.IO.Directory.GetParent(Environment.SystemDirectory).ToString).ToString
     End Function
 
 #End Region
