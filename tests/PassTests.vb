@@ -1,6 +1,6 @@
 ''' <summary>
-''' One test a job of shared/JOBS.md, each through RegistryScanner's public call on input written
-''' into the test registry.
+''' One test for each job of the program, each through RegistryScanner's public call on input
+''' written into the test registry.
 ''' </summary>
 Public Class PassTests
     Inherits ScannerTestBase
